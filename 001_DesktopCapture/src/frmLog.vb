@@ -1,0 +1,5 @@
+''' <summary>
+''' Dialog for the error log. frmmain fills txtLog before showing it.
+''' </summary>
+Public Class frmLog
+End Class
