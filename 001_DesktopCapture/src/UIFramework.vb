@@ -405,3 +405,7 @@ Class UIFramework
         Return Color.FromArgb(channels(0), channels(1), channels(2))
     End Function
 End Class
+
+Enum UIPaletteMode
+    Heavy
+End Enum
