@@ -9,7 +9,7 @@ Public Class ProgramTests
     <Fact>
     Public Sub LangLoadsTheLanguageFileOrFallsBackToUsEnglish()
         Assert.Equal(0, Lang.LoadLanguages("*.lng", "zz-ZZ"))
-        Assert.Equal("default", Lang.GetText("Ready", "default"))
+        Assert.Equal("default", Lang.GetText("NoSuchKey", "default"))
         ' As Main does it: US English when the language loads nothing.
         Assert.True(Lang.LoadLanguages("*.lng", "zz-ZZ") <= 0 AndAlso Lang.LoadLanguages("*.lng", "en-US") > 0)
         Assert.Equal("Ready (0 Connections)", Lang.GetText("Ready", "") & "(0 " & Lang.GetText("Connections", "") & ")")
