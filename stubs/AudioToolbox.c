@@ -47,9 +47,9 @@ typedef struct {
 int AudioQueueNewInput(const AudioStreamBasicDescription *inFormat, AudioQueueInputCallback inCallbackProc,
     void *inUserData, void *inCallbackRunLoop, void *inCallbackRunLoopMode, uint32_t inFlags, Queue **outAQ)
 {
-    Queue *q = calloc(1, sizeof *q);
     const char *path = getenv("AUDIOTOOLBOX_INPUT");
-    if (!q || !inFormat->mBytesPerFrame || inFormat->mSampleRate <= 0)
+    Queue *q;
+    if (!inFormat->mBytesPerFrame || inFormat->mSampleRate <= 0 || !(q = calloc(1, sizeof *q)))
         return -50;
     q->format = *inFormat;
     q->callback = inCallbackProc;
