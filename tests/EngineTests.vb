@@ -1,10 +1,16 @@
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
-Public Class EngineTests
-    Public Sub New()
-        ' Settings go to a folder of the tests', not the user's.
+''' <summary>
+''' Settings go to a folder of the tests', not the user's.
+''' </summary>
+Public MustInherit Class SettingsInTempFolder
+    Protected Sub New()
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(Path.GetTempPath(), "DesktopCaptureTests"))
     End Sub
+End Class
+
+Public Class EngineTests
+    Inherits SettingsInTempFolder
 
     <Fact>
     Public Sub AudioOnlyProviderHasOneAudioDisplayThatNeverYieldsAFrame()

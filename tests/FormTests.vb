@@ -1,9 +1,8 @@
 Public Class FormTests
+    Inherits SettingsInTempFolder
     Private Const PORT As Integer = 19500
 
     Public Sub New()
-        ' Settings go to a folder of the tests', not the user's.
-        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(Path.GetTempPath(), "DesktopCaptureTests"))
         Lang.LoadLanguages("*.lng", "en-US")
         Dim s As DesktopSettingsBase = HAL.CreateSettings()
         s.Port = PORT

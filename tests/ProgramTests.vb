@@ -1,10 +1,6 @@
 Public Class ProgramTests
+    Inherits SettingsInTempFolder
     Private Const PORT As Integer = 19400
-
-    Public Sub New()
-        ' Settings go to a folder of the tests', not the user's.
-        Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Path.Combine(Path.GetTempPath(), "DesktopCaptureTests"))
-    End Sub
 
     <Fact>
     Public Sub LangLoadsTheLanguageFileOrFallsBackToUsEnglish()
