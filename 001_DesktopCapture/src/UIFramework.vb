@@ -51,6 +51,7 @@ Class UIButton
         MyBase.BackColor = c
         m_BorderColor = UIFramework.Brighten(c, m_Multiplier)
         m_TextColor = UIFramework.Alpha(m_BorderColor, 0.8F)
+        DisposeBrushes()
         m_TextBrush = New SolidBrush(m_TextColor)
         m_DisabledTextColor = UIFramework.Alpha(m_BorderColor, 0.2F)
         m_DisabledTextBrush = New SolidBrush(m_DisabledTextColor)
@@ -59,6 +60,15 @@ Class UIButton
         ' outline.
         FlatAppearance.MouseOverBackColor = UIFramework.Brighten(c, m_Multiplier)
         FlatAppearance.MouseDownBackColor = UIFramework.Brighten(c, m_Multiplier)
+    End Sub
+    Private Sub DisposeBrushes()
+        If m_TextBrush IsNot Nothing Then m_TextBrush.Dispose()
+        If m_DisabledTextBrush IsNot Nothing Then m_DisabledTextBrush.Dispose()
+        If m_BackgroundBrush IsNot Nothing Then m_BackgroundBrush.Dispose()
+    End Sub
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing Then DisposeBrushes()
+        MyBase.Dispose(disposing)
     End Sub
     ''' <summary>
     ''' Assignments are ignored, so the button always stays flat.
