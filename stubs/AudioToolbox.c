@@ -1,5 +1,5 @@
 /* Stand-in for the macOS AudioToolbox framework: the six audio-queue calls that
- * 002_CaptureEngine/src/AudioToolbox.vb declares, for recording only. The input is a file of
+ * CaptureEngine/AudioToolbox.vb declares, for recording only. The input is a file of
  * interleaved 32-bit float samples named by the environment variable AUDIOTOOLBOX_INPUT; a
  * thread fills each enqueued buffer from it at the queue's sample rate, with silence after its
  * end (or throughout, when no file is named), and hands the buffer to the queue's callback.

@@ -1,5 +1,5 @@
 ' Stand-in for the Windows Firewall's COM objects HNetCfg.FwPolicy2 and HNetCfg.FWRule, which
-' 001_DesktopCapture/src/Firewall.vb creates with CreateObject. There is no COM here:
+' DesktopCapture/Firewall.vb creates with CreateObject. There is no COM here:
 ' CreateObject makes the class whose ProgId fits. The policy keeps the rules that are added, for
 ' as long as the process runs.
 
