@@ -48,7 +48,7 @@ Public Class AudioToolbox
     ''' On success, outAQ receives the queue handle used by every other call here.
     ''' </summary>
     Declare Function AudioQueueNewInput Lib "/System/Library/Frameworks/AudioToolbox.framework/AudioToolbox" (ByRef inFormat As AudioStreamBasicDescription, ByVal inCallbackProc As IntPtr, ByVal inUserData As IntPtr, ByVal inCallbackRunLoop As IntPtr, ByVal inCallbackRunLoopMode As IntPtr, ByVal inFlags As UInt32, ByRef outAQ As IntPtr) As Integer
-    Declare Function AudioQueueFreeBuffer Lib "/System/Library/Frameworks/AudioToolbox.framework/AudioToolbox" (ByVal m_Queue As IntPtr, ByVal inBuffer As IntPtr) As Integer
+    Declare Function AudioQueueFreeBuffer Lib "/System/Library/Frameworks/AudioToolbox.framework/AudioToolbox" (ByVal inAQ As IntPtr, ByVal inBuffer As IntPtr) As Integer
     Declare Function AudioQueueStart Lib "/System/Library/Frameworks/AudioToolbox.framework/AudioToolbox" (ByVal inAQ As IntPtr, ByVal inStartTime As IntPtr) As Integer
     ''' <summary>
     ''' inImmediate True stops the queue at once. False lets buffers already queued finish first.

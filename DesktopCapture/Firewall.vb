@@ -25,10 +25,10 @@ Public Class Firewall
     Public Shared Function AppRuleExists(ByVal name As String, ByVal filename As String) As Boolean
         filename = filename.ToLower()
 
-        Dim e As Object = (CreateObject("HNetCfg.FwPolicy2")).Rules
+        Dim rules As Object = CreateObject("HNetCfg.FwPolicy2").Rules
 
-        If e IsNot Nothing Then
-            For Each r As Object In e
+        If rules IsNot Nothing Then
+            For Each r As Object In rules
                 Dim rName As String = r.Name
                 Dim rFilename As String = r.ApplicationName
 
@@ -48,10 +48,10 @@ Public Class Firewall
 
     Public Shared Sub OpenApp(ByVal name As String, ByVal filename As String)
         ' Allow any existing rules for this application
-        Dim e As Object = (CreateObject("HNetCfg.FwPolicy2")).Rules
+        Dim rules As Object = CreateObject("HNetCfg.FwPolicy2").Rules
 
-        If e IsNot Nothing Then
-            For Each r As Object In e
+        If rules IsNot Nothing Then
+            For Each r As Object In rules
                 Dim rFilename As String = r.ApplicationName
 
                 If rFilename IsNot Nothing Then
@@ -65,15 +65,15 @@ Public Class Firewall
 
             ' A new named rule is always added as well, because CheckFirewall only calls this
             ' when no rule with this name and path exists.
-            Dim obj As Object = CreateObject("HNetCfg.FWRule")
-            obj.Name = name
-            obj.ApplicationName = filename
-            obj.Enabled = True
+            Dim rule As Object = CreateObject("HNetCfg.FWRule")
+            rule.Name = name
+            rule.ApplicationName = filename
+            rule.Enabled = True
             ' Every profile bit is set, so the rule applies in all network profiles.
-            obj.Profiles = Int32.MaxValue
-            obj.Action = NET_FW_ACTION_ALLOW
+            rule.Profiles = Int32.MaxValue
+            rule.Action = NET_FW_ACTION_ALLOW
 
-            e.Add(obj)
+            rules.Add(rule)
         End If
 
     End Sub
@@ -90,7 +90,7 @@ Public Class Firewall
                 If Not IsElevated() Then
                     Try
                         ' Try relaunching elevated
-                        If My.Application().CommandLineArgs.Count = 0 Then
+                        If My.Application.CommandLineArgs.Count = 0 Then
                             Dim procStartInfo As New ProcessStartInfo()
                             procStartInfo.UseShellExecute = True
                             procStartInfo.FileName = dcLocation
