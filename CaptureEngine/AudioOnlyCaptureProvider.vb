@@ -17,9 +17,7 @@ Public Class AudioOnlyCaptureProvider
     End Function
 
     Public Overrides Function GetWindows() As DesktopWindow()
-        ' Upper bound -1 gives an empty array rather than Nothing, so callers can loop over it
-        ' without a null check.
-        Dim m_Windows(-1) As DesktopWindow
-        Return m_Windows
+        ' An empty array rather than Nothing, so callers can loop over it without a null check.
+        Return New DesktopWindow() {}
     End Function
 End Class

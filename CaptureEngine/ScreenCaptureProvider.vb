@@ -20,7 +20,6 @@ Public Class ScreenCaptureProvider
     End Function
 
     Public Overrides Function GetWindows() As DesktopWindow()
-        Dim m_Windows(-1) As DesktopWindow
-        Return m_Windows
+        Return New DesktopWindow() {}
     End Function
 End Class
